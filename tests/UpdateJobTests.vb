@@ -1,0 +1,43 @@
+Public Class UpdateJobTests
+    Private Const OlderVersion8 As String = "[UnInstall]" & vbCrLf & "Running=0" & vbCrLf & "Version=8.0.0.0" & vbCrLf
+
+    ''' <summary>A copy of the sample site offering 8.2.0.0 with the given FileNames, the installer stand-in as Setup.exe.</summary>
+    Private Function SampleSite(ByVal FileNames As String) As String
+        Dim Site As String = NewFolder()
+        Dim Updates As String = Path.Combine(Site, "Download", "Files", "Updates")
+        Directory.CreateDirectory(Path.Combine(Updates, "8.2.0.0"))
+        File.WriteAllText(Path.Combine(Updates, "UpdateVersion8.xml"),
+            File.ReadAllText(Path.Combine(Root, "stubs", "site", "Download", "Files", "Updates", "UpdateVersion8.xml")).Replace("<FileNames>Setup.exe<", "<FileNames>" & FileNames & "<"))
+        File.Copy(Path.Combine(Here, "Installer.exe"), Path.Combine(Updates, "8.2.0.0", "Setup.exe"))
+        File.Copy(Path.Combine(Here, "Installer.exe"), Path.Combine(Updates, "Evil.exe"))
+        Return Site
+    End Function
+
+    <Fact>
+    Public Sub AcceptedUpdateIsDownloadedIntoUpdatesAndLaunched()
+        Dim Program As String = CopyProgram(OlderVersion8)
+        Dim Port As Integer = FreePort()
+        Dim ExitCode As Integer
+        Using Site As Process = StartSite(SampleSite("Setup.exe,../Evil.exe"), Port)
+            Try
+                ExitCode = RunProgram(Program, Port, "^Continue\?$", "Return")
+            Finally
+                Site.Kill()
+            End Try
+        End Using
+
+        Assert.Equal(0, ExitCode)
+        Dim Updates As String = Path.Combine(Program, "Updates")
+        Assert.True(File.Exists(Path.Combine(Updates, "Setup.exe")))
+        Dim Log As String = Path.Combine(Updates, "Setup.log")
+        For Attempt As Integer = 1 To 100
+            If File.Exists(Log) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.True(File.Exists(Log), "the installer stand-in did not run")
+        Assert.Equal({"Setup.exe", "Setup.log"}, Directory.GetFileSystemEntries(Updates).Select(AddressOf Path.GetFileName).OrderBy(Function(Name) Name))
+        Assert.Equal({"MelreDex.exe", "MelreDex.exe.config", "Telvano.ini", "Updates", "libkernel32.so"}, Directory.GetFileSystemEntries(Program).Select(AddressOf Path.GetFileName).OrderBy(Function(Name) Name, StringComparer.Ordinal))
+        Assert.Equal({Program}, Directory.GetFileSystemEntries(Path.GetDirectoryName(Program)))
+        Assert.Equal(OlderVersion8, File.ReadAllText(Path.Combine(Program, "Telvano.ini")))
+    End Sub
+End Class
