@@ -41,7 +41,7 @@ Public Class Form1
                     Next iAttempts
                     If ConnectionGood = False Then
                         iResult = MsgBox("We cannot seem to connect to the Telvano site.", MsgBoxStyle.OkCancel, "Connected to Web?")
-                        If iResult <> 6 Then
+                        If iResult <> vbCancel Then
                             ConnectionGood = True
                             iAttempts = 0
                         Else

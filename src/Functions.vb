@@ -87,8 +87,10 @@ Public Module Functions
             Dim response As Byte() = UploadObject.UploadFile(sPath, "PUT", sFile)
             Dim responseS As String = System.Text.Encoding.ASCII.GetString(response)
             MsgBox(responseS)
+            Return True
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return False
         End Try
     End Function
 
@@ -254,9 +256,8 @@ Public Module Functions
         Dim TempNum As Integer      'This is the "number" from 0 to one less than the
         'quantity to be selected.
         Dim FoundMatch As Boolean   'T/F flag.
-        ' VB array bounds are upper bounds, so this has Qty + 1 elements. The last slot is
-        ' never set and stays 0.
-        Dim TheNumbers(Qty) As Integer   'The final list of unique numbers From 0 to
+        ' VB array bounds are upper bounds, so Qty - 1 gives Qty elements.
+        Dim TheNumbers(Qty - 1) As Integer   'The final list of unique numbers From 0 to
         'Qty minus one, chosen randomly.
 
         'Seed the random number generator.
@@ -436,6 +437,7 @@ Public Module Functions
         'check for errors
         If lngReturn = 0 Then
         End If
+        Return lngReturn
 
     End Function
 
@@ -579,6 +581,7 @@ Public Module Functions
         Dim sDelimiter As String = strDelimiterType
         Dim lLastCol As Integer = MyGrid.Columns.Count - 1
         Dim sRec As String = ""
+        Dim bRecordWritten As Boolean = False
 
         For i = 0 To MyGrid.Rows.Count - 1
             sRec = ""
@@ -589,13 +592,12 @@ Public Module Functions
                     ' cell stays and splits the record when it is reloaded.
                     sRec += Replace(MyGrid.Rows.Item(i).Cells(j).Value, sDelimiter, "") & IIf(j < lLastCol, sDelimiter, "")
                 Next
-                ' The "~" is added whenever this is not the grid's last row, so a hidden last
-                ' row leaves the text ending in "~".
-                If i < MyGrid.Rows.Count - 1 Then
-                    text += sRec & "~"
-                Else
-                    text += sRec
+                ' The "~" goes only between the records written, so hidden rows add none.
+                If bRecordWritten Then
+                    text += "~"
                 End If
+                text += sRec
+                bRecordWritten = True
             End If
         Next
 
@@ -838,12 +840,10 @@ Public Module Functions
         Using reader As New System.IO.StreamReader(sFile)
             Dim line As String = ""
             line = reader.ReadLine()
-            arrayfromfile.Add(line)
-            ' The final Nothing from ReadLine is also added, so the list always ends with a
-            ' Nothing entry. An empty file gives just that one entry.
+            ' Only the lines read are added; an empty file gives an empty list.
             Do While line IsNot Nothing
-                line = reader.ReadLine()
                 arrayfromfile.Add(line)
+                line = reader.ReadLine()
             Loop
         End Using
         Return arrayfromfile
@@ -855,12 +855,11 @@ Public Module Functions
         Using reader As New System.IO.StreamReader(sFile)
             Dim line As String = ""
             line = reader.ReadLine()
-            ReadFileToString = line & vbCrLf
-            ' Every line gets vbCrLf, and the closing Nothing adds one more: lines "a" and "b"
-            ' give "a" CrLf "b" CrLf CrLf. An empty file gives a single vbCrLf.
+            ' Every line read gets vbCrLf: lines "a" and "b" give "a" CrLf "b" CrLf. An empty
+            ' file gives "".
             Do While line IsNot Nothing
-                line = reader.ReadLine()
                 ReadFileToString = ReadFileToString & line & vbCrLf
+                line = reader.ReadLine()
             Loop
         End Using
 
@@ -993,8 +992,8 @@ Public Module Functions
 
     Public Function CenterText(ByVal MaxLength As Integer, ByVal sText As String) As String
 
-        ' The pad width uses banker's rounding. MaxLength 10 and "abc" give (10 - 3) / 2 =
-        ' 3.5, rounded to 4, so the result is "    abc". Only the left side is padded, and
+        ' The pad width uses banker's rounding. MaxLength 10 and "abc" give 3 + (10 - 3) / 2 =
+        ' 6.5, rounded to 6, so the result is "   abc". Only the left side is padded, and
         ' text longer than MaxLength comes back unchanged.
         Dim padTabulaRasa As String = ""    'Holds the padded text.
 
