@@ -42,6 +42,17 @@ Friend Module Helpers
         Throw New Exception(FileName & " " & Arguments & " did not start")
     End Function
 
+    ''' <summary>Runs Action, then stops Server.</summary>
+    Friend Sub WhileServing(ByVal Server As Process, ByVal Action As Action)
+        Using Server
+            Try
+                Action()
+            Finally
+                Server.Kill()
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>The update-site stand-in, serving Folder.</summary>
     Friend Function StartSite(ByVal Folder As String, ByVal Port As Integer, Optional ByVal Credentials As String = "") As Process
         Return StartServer("python3", """" & Path.Combine(Root, "stubs", "site.py") & """ " & Port & " """ & Folder & """ " & Credentials, Port)

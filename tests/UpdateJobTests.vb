@@ -18,13 +18,7 @@ Public Class UpdateJobTests
         Dim Program As String = CopyProgram(OlderVersion8)
         Dim Port As Integer = FreePort()
         Dim ExitCode As Integer
-        Using Site As Process = StartSite(SampleSite("Setup.exe,../Evil.exe"), Port)
-            Try
-                ExitCode = RunProgram(Program, Port, "^Continue\?$", "Return")
-            Finally
-                Site.Kill()
-            End Try
-        End Using
+        WhileServing(StartSite(SampleSite("Setup.exe,../Evil.exe"), Port), Sub() ExitCode = RunProgram(Program, Port, "^Continue\?$", "Return"))
 
         Assert.Equal(0, ExitCode)
         Dim Updates As String = Path.Combine(Program, "Updates")
@@ -39,5 +33,31 @@ Public Class UpdateJobTests
         Assert.Equal({"MelreDex.exe", "MelreDex.exe.config", "Telvano.ini", "Updates", "libkernel32.so"}, Directory.GetFileSystemEntries(Program).Select(AddressOf Path.GetFileName).OrderBy(Function(Name) Name, StringComparer.Ordinal))
         Assert.Equal({Program}, Directory.GetFileSystemEntries(Path.GetDirectoryName(Program)))
         Assert.Equal(OlderVersion8, File.ReadAllText(Path.Combine(Program, "Telvano.ini")))
+    End Sub
+
+    <Fact>
+    Public Sub CancelWhenTheSiteCannotBeReachedEndsWithoutDownload()
+        Dim Program As String = CopyProgram(OlderVersion8)
+        Assert.Equal(0, RunProgram(Program, FreePort(), "^Connected to Web\?$", "Escape"))
+        Assert.Empty(Directory.GetFileSystemEntries(Path.Combine(Program, "Updates")))
+    End Sub
+
+    <Fact>
+    Public Sub MissingSettingsAreWrittenAndOtherMajorVersionsAreRefused()
+        Dim Program As String = CopyProgram("")
+        File.Delete(Path.Combine(Program, "Telvano.ini"))
+        Dim Port As Integer = FreePort()
+        Dim ExitCode As Integer
+        WhileServing(StartSite(SampleSite("Setup.exe"), Port), Sub() ExitCode = RunProgram(Program, Port, "^MelreDex$", "Return"))
+        Assert.Equal(0, ExitCode)
+        Assert.Equal("[UnInstall]" & vbCrLf & "Running=0" & vbCrLf & "Version=1.1.1.1" & vbCrLf, File.ReadAllText(Path.Combine(Program, "Telvano.ini")))
+        Assert.Empty(Directory.GetFileSystemEntries(Path.Combine(Program, "Updates")))
+    End Sub
+
+    <Fact>
+    Public Sub RunningAddInEndsBeforeAnyUpdate()
+        Dim Program As String = CopyProgram("[UnInstall]" & vbCrLf & "Running=1" & vbCrLf & "Version=8.0.0.0" & vbCrLf)
+        Assert.Equal(0, RunProgram(Program, FreePort(), "^MelreDex$", "Return"))
+        Assert.False(Directory.Exists(Path.Combine(Program, "Updates")))
     End Sub
 End Class
