@@ -131,6 +131,7 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
     const char *all;
     struct hit hit;
     FILE *f;
+    int written = 0;
     if (!section || !key || !value || !file)
         return 0;
     text = read_file(file);
@@ -151,9 +152,8 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
             write_up_to(f, all, all + strlen(all));
             fprintf(f, "[%s]\r\n%s=%s\r\n", section, key, value);
         }
-        if (fclose(f) != 0)
-            f = NULL;
+        written = fclose(f) == 0;
     }
     free(text);
-    return f != NULL;
+    return written;
 }
