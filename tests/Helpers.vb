@@ -78,7 +78,7 @@ Friend Module Helpers
 
     ''' <summary>
     ''' Copies the built program into a new folder (inside a folder of its own, so that writes
-    ''' beside it show) with the given Telvano.ini; returns the program's folder.
+    ''' beside it show) with the given Telvano.ini, if any; returns the program's folder.
     ''' </summary>
     Friend Function CopyProgram(ByVal TelvanoIni As String) As String
         Dim Program As String = Path.Combine(NewFolder(), "program")
@@ -86,7 +86,7 @@ Friend Module Helpers
         For Each Name As String In {"MelreDex.exe", "MelreDex.exe.config", "libkernel32.so"}
             File.Copy(Path.Combine(Root, "src", "bin", Configuration, "net48", Name), Path.Combine(Program, Name))
         Next
-        File.WriteAllText(Path.Combine(Program, "Telvano.ini"), TelvanoIni)
+        If TelvanoIni IsNot Nothing Then File.WriteAllText(Path.Combine(Program, "Telvano.ini"), TelvanoIni)
         Return Program
     End Function
 

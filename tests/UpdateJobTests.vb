@@ -44,8 +44,7 @@ Public Class UpdateJobTests
 
     <Fact>
     Public Sub MissingSettingsAreWrittenAndOtherMajorVersionsAreRefused()
-        Dim Program As String = CopyProgram("")
-        File.Delete(Path.Combine(Program, "Telvano.ini"))
+        Dim Program As String = CopyProgram(Nothing)
         Dim Port As Integer = FreePort()
         Dim ExitCode As Integer
         WhileServing(StartSite(SampleSite("Setup.exe"), Port), Sub() ExitCode = RunProgram(Program, Port, "^MelreDex$", "Return"))
