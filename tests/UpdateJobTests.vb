@@ -1,8 +1,12 @@
 Public Class UpdateJobTests
     Private Const OlderVersion8 As String = "[UnInstall]" & vbCrLf & "Running=0" & vbCrLf & "Version=8.0.0.0" & vbCrLf
 
-    ''' <summary>A copy of the sample site offering 8.2.0.0 with the given FileNames, the installer stand-in as Setup.exe.</summary>
-    Private Function SampleSite(ByVal FileNames As String) As String
+    ''' <summary>
+    ''' Runs Program against a copy of the sample site offering 8.2.0.0 with the given FileNames
+    ''' (the installer stand-in as Setup.exe), answers the box titled Title with Return, and
+    ''' returns the exit code.
+    ''' </summary>
+    Private Function RunAgainstSampleSite(ByVal Program As String, ByVal FileNames As String, ByVal Title As String) As Integer
         Dim Site As String = NewFolder()
         Dim Updates As String = Path.Combine(Site, "Download", "Files", "Updates")
         Directory.CreateDirectory(Path.Combine(Updates, "8.2.0.0"))
@@ -10,17 +14,16 @@ Public Class UpdateJobTests
             File.ReadAllText(Path.Combine(Root, "stubs", "site", "Download", "Files", "Updates", "UpdateVersion8.xml")).Replace("<FileNames>Setup.exe<", "<FileNames>" & FileNames & "<"))
         File.Copy(Path.Combine(Here, "Installer.exe"), Path.Combine(Updates, "8.2.0.0", "Setup.exe"))
         File.Copy(Path.Combine(Here, "Installer.exe"), Path.Combine(Updates, "Evil.exe"))
-        Return Site
+        Dim Port As Integer = FreePort()
+        Dim ExitCode As Integer
+        WhileServing(StartSite(Site, Port), Sub() ExitCode = RunProgram(Program, Port, Title, "Return"))
+        Return ExitCode
     End Function
 
     <Fact>
     Public Sub AcceptedUpdateIsDownloadedIntoUpdatesAndLaunched()
         Dim Program As String = CopyProgram(OlderVersion8)
-        Dim Port As Integer = FreePort()
-        Dim ExitCode As Integer
-        WhileServing(StartSite(SampleSite("Setup.exe,../Evil.exe"), Port), Sub() ExitCode = RunProgram(Program, Port, "^Continue\?$", "Return"))
-
-        Assert.Equal(0, ExitCode)
+        Assert.Equal(0, RunAgainstSampleSite(Program, "Setup.exe,../Evil.exe", "^Continue\?$"))
         Dim Updates As String = Path.Combine(Program, "Updates")
         Assert.True(File.Exists(Path.Combine(Updates, "Setup.exe")))
         Dim Log As String = Path.Combine(Updates, "Setup.log")
@@ -45,10 +48,7 @@ Public Class UpdateJobTests
     <Fact>
     Public Sub MissingSettingsAreWrittenAndOtherMajorVersionsAreRefused()
         Dim Program As String = CopyProgram(Nothing)
-        Dim Port As Integer = FreePort()
-        Dim ExitCode As Integer
-        WhileServing(StartSite(SampleSite("Setup.exe"), Port), Sub() ExitCode = RunProgram(Program, Port, "^MelreDex$", "Return"))
-        Assert.Equal(0, ExitCode)
+        Assert.Equal(0, RunAgainstSampleSite(Program, "Setup.exe", "^MelreDex$"))
         Assert.Equal("[UnInstall]" & vbCrLf & "Running=0" & vbCrLf & "Version=1.1.1.1" & vbCrLf, File.ReadAllText(Path.Combine(Program, "Telvano.ini")))
         Assert.Empty(Directory.GetFileSystemEntries(Path.Combine(Program, "Updates")))
     End Sub
