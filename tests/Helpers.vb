@@ -12,9 +12,14 @@ Friend Module Helpers
 
     Private ReadOnly Configuration As String = New DirectoryInfo(Here).Parent.Name
 
+    Private ReadOnly Folders As New List(Of String)
+
+    ''' <summary>A new temporary folder, deleted when the tests are unloaded.</summary>
     Friend Function NewFolder() As String
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "MelreDexTest-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Folder)
+        If Folders.Count = 0 Then AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Folders.ForEach(Sub(Made) Directory.Delete(Made, True))
+        Folders.Add(Folder)
         Return Folder
     End Function
 
