@@ -96,23 +96,27 @@ Friend Module Helpers
     End Function
 
     ''' <summary>
-    ''' Runs the program as a user would, through a proxy on ProxyPort, answers the message box
-    ''' titled Title with Key (xdotool), and returns its exit code.
+    ''' Runs the program as a user would, through a proxy on ProxyPort, answers the message boxes
+    ''' titled Title with Key (xdotool), and returns its exit code and, in Boxes, how many
+    ''' boxes it answered.
     ''' </summary>
-    Friend Function RunProgram(ByVal Program As String, ByVal ProxyPort As Integer, ByVal Title As String, ByVal Key As String) As Integer
+    Friend Function RunProgram(ByVal Program As String, ByVal ProxyPort As Integer, ByVal Title As String, ByVal Key As String, Optional ByRef Boxes As Integer = 0) As Integer
         Dim Start As New ProcessStartInfo("mono", """" & Path.Combine(Program, "MelreDex.exe") & """") With {.UseShellExecute = False}
         Start.EnvironmentVariables("MONO_IOMAP") = "all"
         Start.EnvironmentVariables("http_proxy") = "http://127.0.0.1:" & ProxyPort
         Using Run As Process = Process.Start(Start)
             ' The key is sent again while the box stays open: a box can be found before it takes keys.
-            Dim Deadline As Date = Now.AddSeconds(60)
+            ' One xdotool call focuses the box and sends the key, so that no key goes to the next box unseen;
+            ' only shown windows are searched, as the tests' own closed boxes may share the title.
+            Dim Deadline As Date = Now.AddSeconds(60), Answered As New HashSet(Of String)
             Do Until Run.WaitForExit(500) OrElse Now > Deadline
-                Dim Window As String = Xdotool("search --name '" & Title & "'").Split(vbLf(0))(0).Trim()
+                Dim Window As String = Xdotool("search --onlyvisible --name '" & Title & "'").Split(vbLf(0))(0).Trim()
                 If Window <> "" Then
-                    Xdotool("windowfocus --sync " & Window)
-                    Xdotool("key " & Key)
+                    Answered.Add(Window)
+                    Xdotool("windowfocus --sync " & Window & " key " & Key)
                 End If
             Loop
+            Boxes = Answered.Count
             If Not Run.HasExited Then
                 Run.Kill()
                 Run.WaitForExit()
