@@ -132,9 +132,11 @@ Public Class Form1
                             dlclient.DownloadFile(sgetfrom, sWriteTo)
                         End If
                     Catch ex As HttpListenerException
-                        Console.WriteLine("Error accessing " + sgetfrom + " - " + ex.Message)
+                        MsgBox("Error accessing " + sgetfrom + " - " + ex.Message)
+                        Continue For
                     Catch e As Exception
-                        Console.WriteLine("Error accessing " + sgetfrom + " - " + e.Message)
+                        MsgBox("Error accessing " + sgetfrom + " - " + e.Message)
+                        Continue For
                     End Try
                     Application.DoEvents()
 
@@ -145,6 +147,7 @@ Public Class Form1
 
                     End If
                 Next idx
+                dlclient.Dispose()
 
             Else
                 MsgBox("No File Names were found to Update")

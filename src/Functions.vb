@@ -62,12 +62,9 @@ Public Module Functions
         Dim bCopySuccessful = True
         Try
             If Path <> NewPath Then
-                ' Paths are compared as exact strings. The target is deleted first because
-                ' File.Copy without overwrite throws if the target exists, and deleting a
-                ' missing file does not throw. If the copy then fails, the old target is
-                ' already gone.
-                File.Delete(NewPath)
-                File.Copy(Path, NewPath)
+                ' Paths are compared as exact strings. An existing target is overwritten; if
+                ' the copy fails, it is kept.
+                File.Copy(Path, NewPath, True)
             Else
                 MsgBox("Cannot Create a Duplicate League")
                 bCopySuccessful = False
@@ -158,7 +155,9 @@ Public Module Functions
                     myColumnValues(i) = myColumnValues(i).Trim()
                     If myColumnValues(i) = "" Then
                         ' Blank fields become "0" before the DataRow converts them to the
-                        ' column type, even in string columns.
+                        ' column type, even in string columns. "0" is no date or Boolean, so
+                        ' blanks in those columns are left null.
+                        If t.Columns(i).DataType Is GetType(Date) Or t.Columns(i).DataType Is GetType(Boolean) Then Continue For
                         myColumnValues(i) = "0"
                     End If
                     myRow(i) = myColumnValues(i).ToString
@@ -447,27 +446,27 @@ Public Module Functions
         Dim strHolderArray() As String 'array variable
         Grid.Rows.Clear()
         If File.Exists(filetable) Then
-            Dim strmReader As StreamReader = New StreamReader(filetable)
-            Do While strmReader.Peek <> -1
-                strHolder = strmReader.ReadLine()
-                ' Blank or whitespace-only lines are neither added nor counted.
-                If Trim(strHolder) <> "" Then
-                    strHolderArray = Split(strHolder, ",")
-                    If iColToExclude > -1 Then
-                        ' iColToExclude is zero-based. A line with fewer fields throws here.
-                        strHolderArray(iColToExclude) = ""
+            Using strmReader As StreamReader = New StreamReader(filetable)
+                Do While strmReader.Peek <> -1
+                    strHolder = strmReader.ReadLine()
+                    ' Blank or whitespace-only lines are neither added nor counted.
+                    If Trim(strHolder) <> "" Then
+                        strHolderArray = Split(strHolder, ",")
+                        If iColToExclude > -1 Then
+                            ' iColToExclude is zero-based. A line with fewer fields throws here.
+                            strHolderArray(iColToExclude) = ""
+                        End If
+                        ' With the flag set, the first two counted lines are skipped, since both 0
+                        ' and 1 pass the test. Skipped lines still count toward the result.
+                        If bNeedToSkipHeader And iRecordCount <= 1 Then
+                            'do nothing
+                        Else
+                            Grid.Rows.Add(strHolderArray)
+                        End If
+                        iRecordCount = iRecordCount + 1
                     End If
-                    ' With the flag set, the first two counted lines are skipped, since both 0
-                    ' and 1 pass the test. Skipped lines still count toward the result.
-                    If bNeedToSkipHeader And iRecordCount <= 1 Then
-                        'do nothing
-                    Else
-                        Grid.Rows.Add(strHolderArray)
-                    End If
-                    iRecordCount = iRecordCount + 1
-                End If
-            Loop
-            strmReader.Close()
+                Loop
+            End Using
         End If
         Return iRecordCount
     End Function
@@ -482,23 +481,23 @@ Public Module Functions
         Grid.Rows.Clear()
         If File.Exists(filetable) Then
 
-            Dim strmReader As StreamReader = New StreamReader(filetable)
-            Do While strmReader.Peek <> -1
-                strHolder = strmReader.ReadLine()
-                strHolderArray = Split(strHolder, ",")
-                If iColToExclude > -1 Then
-                    strHolderArray(iColToExclude) = ""
-                End If
-                ' Same two-line skip as above, but here blank lines are counted and added as
-                ' rows.
-                If bNeedToSkipHeader And iRecordCount <= 1 Then
-                    'do nothing
-                Else
-                    Grid.Rows.Add(strHolderArray)
-                End If
-                iRecordCount = iRecordCount + 1
-            Loop
-            strmReader.Close()
+            Using strmReader As StreamReader = New StreamReader(filetable)
+                Do While strmReader.Peek <> -1
+                    strHolder = strmReader.ReadLine()
+                    strHolderArray = Split(strHolder, ",")
+                    If iColToExclude > -1 Then
+                        strHolderArray(iColToExclude) = ""
+                    End If
+                    ' Same two-line skip as above, but here blank lines are counted and added as
+                    ' rows.
+                    If bNeedToSkipHeader And iRecordCount <= 1 Then
+                        'do nothing
+                    Else
+                        Grid.Rows.Add(strHolderArray)
+                    End If
+                    iRecordCount = iRecordCount + 1
+                Loop
+            End Using
         End If
         Return iRecordCount
     End Function
@@ -787,8 +786,8 @@ Public Module Functions
 
         Next
 
-        If blnBold Then text += ""
-        If blnItalic Then text += ""
+        If blnBold Then text += "</b>"
+        If blnItalic Then text += "</i>"
         text += "</span></html>"
         ' Select(0, TextLength) leaves the whole text selected rather than the caller's
         ' earlier selection.
@@ -1025,15 +1024,16 @@ Public Module Functions
 
         Catch e As System.Net.WebException
 
-            textFileReader = New StreamReader(e.Response.GetResponseStream)
+            ' A connection that fails outright has no response to read.
+            If e.Response IsNot Nothing Then
+                textFileReader = New StreamReader(e.Response.GetResponseStream)
 
-            Dim sDetailedErrorMsg As String = textFileReader.ReadToEnd
+                Dim sDetailedErrorMsg As String = textFileReader.ReadToEnd
+            End If
             MsgBox("Unable to Read XML File")
         Finally
-
+            tr.Close()
         End Try
-
-        tr.Close()
     End Sub
 
     Public Function CompareFileVersion(ByVal strFileName1 As String, ByVal strFileName2 As String) As Integer
@@ -1070,9 +1070,9 @@ Public Module Functions
         Next i
 
 
-        ' When the second string has extra parts, only its last part is checked: "1.2" against
-        ' "1.2.0" stays 0, and "1.2" against "1.2.5" gives -1.
-        If UBound(astrTemp2) > UBound(astrTemp1) And CDbl(astrTemp2(UBound(astrTemp2))) <> 0 Then
+        ' When the parts compared are equal and the second string has extra parts, only its
+        ' last part is checked: "1.2" against "1.2.0" stays 0, and "1.2" against "1.2.5" gives -1.
+        If intResult = 0 And UBound(astrTemp2) > UBound(astrTemp1) And CDbl(astrTemp2(UBound(astrTemp2))) <> 0 Then
             intResult = -1
         End If
         Return CInt(intResult)

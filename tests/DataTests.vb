@@ -18,12 +18,14 @@ Public Class DataTests
 
     <Fact>
     Public Sub ReadCsvBuildsTypedColumnsAndFillsBlanks()
-        File.WriteAllText(Path.Combine(Folder, "members.csv"), "Name,Age,Paid,Fee" & vbCrLf & "202,3,11,5" & vbCrLf & "Ann,42,True,1.5" & vbCrLf & "Bob, ,False," & vbCrLf)
-        Dim Table As DataTable = Read_CSV("members.csv", Folder)
+        File.WriteAllText(Path.Combine(Folder, "members.csv"), "Name,Age,Paid,Fee,Joined" & vbCrLf & "202,3,11,5,135" & vbCrLf & "Ann,42,True,1.5,2020-01-02" & vbCrLf & "Bob, ,False,,2021-03-04" & vbCrLf & "Cy,,,," & vbCrLf)
+        Dim Table As DataTable = Nothing
+        Assert.Equal(0, CloseMessageBoxes(Sub() Table = Read_CSV("members.csv", Folder)))
         Assert.Equal("MyTable", Table.TableName)
-        Assert.Equal({GetType(String), GetType(Integer), GetType(Boolean), GetType(Decimal)}, Table.Columns.Cast(Of DataColumn).Select(Function(Column) Column.DataType))
-        Assert.Equal(New Object() {"Ann", 42, True, 1.5D}, Table.Rows(0).ItemArray)
-        Assert.Equal(New Object() {"Bob", 0, False, 0D}, Table.Rows(1).ItemArray)
+        Assert.Equal({GetType(String), GetType(Integer), GetType(Boolean), GetType(Decimal), GetType(Date)}, Table.Columns.Cast(Of DataColumn).Select(Function(Column) Column.DataType))
+        Assert.Equal(New Object() {"Ann", 42, True, 1.5D, #1/2/2020#}, Table.Rows(0).ItemArray)
+        Assert.Equal(New Object() {"Bob", 0, False, 0D, #3/4/2021#}, Table.Rows(1).ItemArray)
+        Assert.Equal(New Object() {"Cy", 0, DBNull.Value, 0D, DBNull.Value}, Table.Rows(2).ItemArray)
     End Sub
 
     <Fact>

@@ -58,5 +58,6 @@ Public Class SiteTests
         Assert.Equal(0, CompareFileVersion("8.2.0.0", "8.2.0.0"))
         Assert.Equal(-1, CompareFileVersion("1.2", "1.2.5"))
         Assert.Equal(0, CompareFileVersion("1.2", "1.2.0"))
+        Assert.Equal(1, CompareFileVersion("1.3", "1.2.5"))
     End Sub
 End Class

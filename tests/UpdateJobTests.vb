@@ -3,10 +3,10 @@ Public Class UpdateJobTests
 
     ''' <summary>
     ''' Runs Program against a copy of the sample site offering 8.2.0.0 with the given FileNames
-    ''' (the installer stand-in as Setup.exe), answers the box titled Title with Return, and
-    ''' returns the exit code.
+    ''' (the installer stand-in as Setup.exe), answers the boxes titled Title with Return, and
+    ''' returns the exit code and, in Boxes, how many boxes it answered.
     ''' </summary>
-    Private Function RunAgainstSampleSite(ByVal Program As String, ByVal FileNames As String, ByVal Title As String) As Integer
+    Private Function RunAgainstSampleSite(ByVal Program As String, ByVal FileNames As String, ByVal Title As String, Optional ByRef Boxes As Integer = 0) As Integer
         Dim Site As String = NewFolder()
         Dim Updates As String = Path.Combine(Site, "Download", "Files", "Updates")
         Directory.CreateDirectory(Path.Combine(Updates, "8.2.0.0"))
@@ -15,8 +15,9 @@ Public Class UpdateJobTests
         File.Copy(Path.Combine(Here, "Installer.exe"), Path.Combine(Updates, "8.2.0.0", "Setup.exe"))
         File.Copy(Path.Combine(Here, "Installer.exe"), Path.Combine(Updates, "Evil.exe"))
         Dim Port As Integer = FreePort()
-        Dim ExitCode As Integer
-        WhileServing(StartSite(Site, Port), Sub() ExitCode = RunProgram(Program, Port, Title, "Return"))
+        Dim ExitCode As Integer, Answered As Integer
+        WhileServing(StartSite(Site, Port), Sub() ExitCode = RunProgram(Program, Port, Title, "Return", Answered))
+        Boxes = Answered
         Return ExitCode
     End Function
 
@@ -39,10 +40,21 @@ Public Class UpdateJobTests
     End Sub
 
     <Fact>
-    Public Sub CancelWhenTheSiteCannotBeReachedEndsWithoutDownload()
+    Public Sub FailedDownloadIsReportedAndNothingIsLaunched()
         Dim Program As String = CopyProgram(OlderVersion8)
-        Assert.Equal(0, RunProgram(Program, FreePort(), "^Connected to Web\?$", "Escape"))
+        Dim Boxes As Integer
+        Assert.Equal(0, RunAgainstSampleSite(Program, "Missing.exe", "^(Continue\?|MelreDex)$", Boxes))
+        Assert.Equal(2, Boxes)
         Assert.Empty(Directory.GetFileSystemEntries(Path.Combine(Program, "Updates")))
+    End Sub
+
+    <Fact>
+    Public Sub WhenTheSiteCannotBeReachedCancelEndsAndOkGoesOnWithoutDownload()
+        For Each Answer As String() In {({"^Connected to Web\?$", "Escape"}), ({"^(Connected to Web\?|MelreDex)$", "Return"})}
+            Dim Program As String = CopyProgram(OlderVersion8)
+            Assert.Equal(0, RunProgram(Program, FreePort(), Answer(0), Answer(1)))
+            Assert.Empty(Directory.GetFileSystemEntries(Path.Combine(Program, "Updates")))
+        Next
     End Sub
 
     <Fact>
