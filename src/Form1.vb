@@ -21,7 +21,7 @@ Public Class Form1
 
             Dim sVersion As String = GetIniSetting("1.1.1.1", Application.StartupPath & "\Telvano.ini", "UnInstall", "Version")
 
-            Dim sNewVersionAvailable As Boolean = False
+            Dim blnNewVersionAvailable As Boolean = False
             Dim sFileNames As String = ""
             Dim sNewVersion As String = ""
 
@@ -53,11 +53,11 @@ Public Class Form1
                 If ConnectionGood Then
 
                     sFileNames = ""
-                    sNewVersionAvailable = False
+                    blnNewVersionAvailable = False
                     sNewVersion = ""
                     ReadXMLFile("http://www.updates.example/Download/Files/Updates/UpdateVersion8.xml", sFileNames, sNewVersion)
 
-                    sNewVersionAvailable = False
+                    blnNewVersionAvailable = False
                     If Mid(sVersion, 1, 1) <> Mid(sNewVersion, 1, 1) Then
                         MsgBox("You cannot update other Versions of Telvano with " & sNewVersion & "!")
                         End
@@ -65,10 +65,10 @@ Public Class Form1
                     lResult = 0
                     lResult = CompareFileVersion(sVersion, sNewVersion)
                     If (lResult = -1) Then
-                        sNewVersionAvailable = True
+                        blnNewVersionAvailable = True
                     End If
 
-                    If (sNewVersionAvailable = True) Then
+                    If (blnNewVersionAvailable = True) Then
                         If CheckForUpdates(sFileNames, sVersion, sNewVersion) = True Then
                             Application.DoEvents()
                             End

@@ -994,13 +994,13 @@ Public Module Functions
         ' The pad width uses banker's rounding. MaxLength 10 and "abc" give 3 + (10 - 3) / 2 =
         ' 6.5, rounded to 6, so the result is "   abc". Only the left side is padded, and
         ' text longer than MaxLength comes back unchanged.
-        Dim padTabulaRasa As String = ""    'Holds the padded text.
+        Dim sPaddedText As String = ""    'Holds the padded text.
 
         'pads spaces to text depending on the maxlength property
-        padTabulaRasa = sText.PadLeft(sText.Length + (MaxLength - sText.Length) / 2)
+        sPaddedText = sText.PadLeft(sText.Length + (MaxLength - sText.Length) / 2)
 
 
-        Return padTabulaRasa
+        Return sPaddedText
     End Function
 
     Public Sub ReadXMLFile(ByVal sFileToRead As String, ByRef sFileNames As String, ByRef sVersion As String)
@@ -1103,32 +1103,31 @@ Public Module Functions
     Public Sub SetWebBrowserMarginsToGLPNeeds()
         'This sets the registry entries for the margins for the webbrowswer control if they are not appropriate, makes one call vs. reading in the registry and setting the printdialog object
         Dim oPrintDialog As New PrintDialog
-        Dim dLeftHalfInch = 0.0
-        Dim dLeftPrinterMargin = 0.0
-        Dim dRightHalfInch = 0.0
-        Dim dRightPrinterMargin = 0.0
-        ' Despite their names, the Left variables hold top and bottom values and the Right
-        ' ones hold left and right. PrintableArea is in hundredths of an inch.
-        dLeftHalfInch = oPrintDialog.PrinterSettings.DefaultPageSettings.PrintableArea.Top
+        Dim dTopMargin = 0.0
+        Dim dBottomMargin = 0.0
+        Dim dLeftMargin = 0.0
+        Dim dRightMargin = 0.0
+        ' PrintableArea is in hundredths of an inch.
+        dTopMargin = oPrintDialog.PrinterSettings.DefaultPageSettings.PrintableArea.Top
         ' Bottom margin is paper height minus the printable bottom edge: 1100 - 1082 = 18,
         ' written as 0.18.
-        dLeftPrinterMargin = oPrintDialog.PrinterSettings.DefaultPageSettings.PaperSize.Height - oPrintDialog.PrinterSettings.DefaultPageSettings.PrintableArea.Bottom
-        dRightHalfInch = oPrintDialog.PrinterSettings.DefaultPageSettings.PrintableArea.Left
-        dRightPrinterMargin = oPrintDialog.PrinterSettings.DefaultPageSettings.PaperSize.Width - oPrintDialog.PrinterSettings.DefaultPageSettings.PrintableArea.Right
+        dBottomMargin = oPrintDialog.PrinterSettings.DefaultPageSettings.PaperSize.Height - oPrintDialog.PrinterSettings.DefaultPageSettings.PrintableArea.Bottom
+        dLeftMargin = oPrintDialog.PrinterSettings.DefaultPageSettings.PrintableArea.Left
+        dRightMargin = oPrintDialog.PrinterSettings.DefaultPageSettings.PaperSize.Width - oPrintDialog.PrinterSettings.DefaultPageSettings.PrintableArea.Right
         ' A top offset of 18 becomes 0.18, which is below 0.5 and is raised to "0.5". The
         ' other margins are written as the printer reports them. Only HKEY_CURRENT_USER is
         ' changed.
-        If dLeftHalfInch / 100 < 0.5 Then
+        If dTopMargin / 100 < 0.5 Then
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_top", "0.5", Microsoft.Win32.RegistryValueKind.String)
         Else
-            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_top", CStr(dLeftHalfInch / 100), Microsoft.Win32.RegistryValueKind.String)
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_top", CStr(dTopMargin / 100), Microsoft.Win32.RegistryValueKind.String)
         End If
 
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_bottom", CStr(dLeftPrinterMargin / 100), Microsoft.Win32.RegistryValueKind.String)
+        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_bottom", CStr(dBottomMargin / 100), Microsoft.Win32.RegistryValueKind.String)
 
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_left", CStr(dRightHalfInch / 100), Microsoft.Win32.RegistryValueKind.String)
+        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_left", CStr(dLeftMargin / 100), Microsoft.Win32.RegistryValueKind.String)
 
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_right", CStr(dRightPrinterMargin / 100), Microsoft.Win32.RegistryValueKind.String)
+        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_right", CStr(dRightMargin / 100), Microsoft.Win32.RegistryValueKind.String)
         'this sets the document mode to the newest possible value in SetValue keyname, widthout this registry setting the IE controls drop down to the previous version
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_BROWSER_EMULATION", "GolfLeaguePro.Exe", 8000, Microsoft.Win32.RegistryValueKind.DWord)
         oPrintDialog = Nothing
