@@ -10,7 +10,6 @@ Public Class Form1
         Dim lResult As Int32 = 0
         Dim iResult As Integer = 0
         Dim iAttempts As Integer = 0
-        Dim j As Integer = 1
         Dim ConnectionGood As Boolean = False
         Using WaitCursor As New WaitCursor
             WaitCursor.SetCursorAllForms(Cursors.WaitCursor)
@@ -28,14 +27,13 @@ Public Class Form1
             If sRunning = "0" Then
 
                 If Not Directory.Exists(sWriteToPath) Then
-                    Dim Dir As DirectoryInfo = Directory.CreateDirectory(sWriteToPath)
+                    Directory.CreateDirectory(sWriteToPath)
                 End If
 
                 While (ConnectionGood = False)
                     For iAttempts = 1 To 10
                         ConnectionGood = IsConnectionAvailable(sWebsitePath)
                         If ConnectionGood Then
-                            j = iAttempts
                             iAttempts = 10
                         End If
                     Next iAttempts
@@ -57,12 +55,10 @@ Public Class Form1
                     sNewVersion = ""
                     ReadXMLFile("http://www.updates.example/Download/Files/Updates/UpdateVersion8.xml", sFileNames, sNewVersion)
 
-                    blnNewVersionAvailable = False
                     If Mid(sVersion, 1, 1) <> Mid(sNewVersion, 1, 1) Then
                         MsgBox("You cannot update other Versions of Telvano with " & sNewVersion & "!")
                         End
                     End If
-                    lResult = 0
                     lResult = CompareFileVersion(sVersion, sNewVersion)
                     If (lResult = -1) Then
                         blnNewVersionAvailable = True
@@ -102,7 +98,6 @@ Public Class Form1
         Dim idx As Integer
 
         Dim myStringCollection As ArrayList
-        iRes = 0
         iRes = MsgBox("There is a new Updated Version (From " & sOldVersion & " to " & sNewVersion & ") of Telvano is available." & vbCrLf & vbCrLf & "Would you like to Download this Update?", MsgBoxStyle.YesNo, "Continue?")
 
         If iRes = vbYes Then

@@ -1,6 +1,5 @@
 Imports System.Net
 Imports System.IO
-Imports System.Security
 
 Public Module Functions
     ' IniSetting DLL functions and structures
@@ -160,7 +159,7 @@ Public Module Functions
                         If t.Columns(i).DataType Is GetType(Date) Or t.Columns(i).DataType Is GetType(Boolean) Then Continue For
                         myColumnValues(i) = "0"
                     End If
-                    myRow(i) = myColumnValues(i).ToString
+                    myRow(i) = myColumnValues(i)
                 Next
                 t.Rows.Add(myRow)
             End While
@@ -215,8 +214,6 @@ Public Module Functions
                 'BIT - 11
             Case "BIT"
                 sConvertedVal = "11"
-            Case Else
-                sConvertedVal = sConvertedVal
         End Select
 
         Return sConvertedVal
@@ -633,7 +630,7 @@ Public Module Functions
     Public Function LoadArrayFromFile(ByVal filetable As String, ByRef myList As ArrayList, ByVal dNeedToSkipHeader As Boolean)
         'read in file line by line and put each line into a member of an arraylist
         'used in schedule processing
-        Dim iLineCount As Object = 0
+        Dim iLineCount As Integer = 0
         Dim strHolder As String = ""
         If File.Exists(filetable) Then
 
@@ -717,7 +714,7 @@ Public Module Functions
         Dim shortSize As Short
 
 
-        If Box.Text.Length = Nothing Then Return text   'exit early if nothing to process else rspec type will be set to rich
+        If Box.Text.Length = 0 Then Return text   'exit early if nothing to process else rspec type will be set to rich
 
 
         Dim start As Long = 0
@@ -750,7 +747,7 @@ Public Module Functions
         For i = 2 To Box.Text.Length
             Box.Select(i - 1, 1)
             ' A line feed gets "<br>" and is still appended as text below.
-            If Box.Text.Substring(i - 1, 1) = Convert.ToChar(10) Then
+            If Box.Text.Substring(i - 1, 1) = vbLf Then
                 text += "<br>"
             End If
             ' A new span starts only when color, font or size changes. Bold and italic are
@@ -961,8 +958,6 @@ Public Module Functions
             ' repeated number keeps the later record.
             IndexedMemberList(sTempVal(0)) = sTempVal(2) & " " & sTempVal(1)  'found it!
         Next
-        For i = 0 To IndexedMemberList.Count - 1
-        Next
         Return IndexedMemberList
     End Function
 
@@ -1014,10 +1009,10 @@ Public Module Functions
             ' Element names match anywhere in the document. A later match overwrites an
             ' earlier one, and outputs not found keep the caller's values.
             While tr.Read()
-                If (tr.Name.ToString = "FileNames") Then
+                If (tr.Name = "FileNames") Then
                     sFileNames = Trim(tr.ReadString)
                 End If
-                If tr.Name.ToString = "AvailableVersion" Then
+                If tr.Name = "AvailableVersion" Then
                     sVersion = Trim(tr.ReadString)
                 End If
             End While
@@ -1041,19 +1036,15 @@ Public Module Functions
         '0  The files have the same version numbers.
         '1  The first file has a higher version number.
         '-1  The second file has a higher version number.
-        Dim intResult
+        Dim intResult As Integer
         Dim astrTemp1() As String
         Dim astrTemp2() As String
         Dim i As Integer
 
         intResult = 0
-        Dim arr1 As Object
-        Dim arr2 As Object
-        arr1 = strFileName1
-        arr2 = strFileName2
 
-        astrTemp1 = Split(arr1, ".")
-        astrTemp2 = Split(arr2, ".")
+        astrTemp1 = Split(strFileName1, ".")
+        astrTemp2 = Split(strFileName2, ".")
         For i = 0 To UBound(astrTemp1)
 
             ' Parts compare as integers, so "1.2.10" is higher than "1.2.9". Parts are read by
@@ -1075,7 +1066,7 @@ Public Module Functions
         If intResult = 0 And UBound(astrTemp2) > UBound(astrTemp1) And CDbl(astrTemp2(UBound(astrTemp2))) <> 0 Then
             intResult = -1
         End If
-        Return CInt(intResult)
+        Return intResult
     End Function
 
     Public Function GetRandomNumber(ByVal vnMinimumNumber As Integer, ByVal vnMaximumNumber As Integer)
@@ -1134,26 +1125,19 @@ Public Module Functions
     End Sub
 
     Public Sub GetWebBrowserMargins(ByRef MarginLeft As String, ByRef MarginRight As String, ByRef MarginTop As String, ByRef MarginBottom As String)
-        Dim oPrintDialog As New PrintDialog
-
         ' "1.00" applies when a value is missing. If the PageSetup key itself is absent,
         ' GetValue returns Nothing.
         MarginTop = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_top", "1.00")
         MarginBottom = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_bottom", "1.00")
         MarginLeft = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_left", "1.00")
         MarginRight = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_right", "1.00")
-
-        oPrintDialog = Nothing
     End Sub
 
     Public Sub SetWebBrowserMargins(ByVal MarginLeft As String, ByVal MarginRight As String, ByVal MarginTop As String, ByVal MarginBottom As String)
-        Dim oPrintDialog As New PrintDialog
-
         ' SetValue creates the key if needed and stores these strings as REG_SZ.
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_top", MarginTop)
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_bottom", MarginBottom)
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_left", MarginLeft)
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\Microsoft\Internet Explorer\PageSetup\", "margin_right", MarginRight)
-        oPrintDialog = Nothing
     End Sub
 End Module
