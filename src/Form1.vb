@@ -126,7 +126,7 @@ Public Class Form1
                         If Not (System.IO.File.Exists(sgetfrom)) Then
                             dlclient.DownloadFile(sgetfrom, sWriteTo)
                         End If
-                    Catch ex As HttpListenerException
+                    Catch ex As WebException
                         MsgBox("Error accessing " + sgetfrom + " - " + ex.Message)
                         Continue For
                     Catch e As Exception

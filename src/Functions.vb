@@ -552,7 +552,7 @@ Public Module Functions
             request.KeepAlive = False
             ' The whole file is read into memory before the request stream is opened.
             Dim fs As System.IO.FileStream = File.OpenRead(sFile)
-            Dim buffer() As Byte = New [Byte](fs.Length - 1) {}
+            Dim buffer() As Byte = New Byte(fs.Length - 1) {}
             fs.Read(buffer, 0, buffer.Length)
             fs.Close()
             Dim requestStream As System.IO.Stream = request.GetRequestStream()
